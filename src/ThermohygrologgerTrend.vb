@@ -41,18 +41,17 @@ Public Class ThermohygrologgerTrend
         If tMax = tMin Then tMax = tMin + 10
 
         Using font As New Font(Me.Font.FontFamily, 8), gridPen As New Pen(Color.LightGray)
-            g.DrawRectangle(Pens.Black, plot)
-
             For v = CInt(tMin) To CInt(tMax) Step 10
                 Dim y As Single = ScaleY(plot, v, tMin, tMax)
                 g.DrawLine(gridPen, plot.Left, y, plot.Right, y)
                 g.DrawString(v.ToString, font, Brushes.Red, 2, y - 6)
             Next v
+            g.DrawRectangle(Pens.Black, plot)
             For v = 0 To 100 Step 20
                 g.DrawString(v.ToString, font, Brushes.Blue, plot.Right + 4, ScaleY(plot, v, 0, 100) - 6)
             Next v
             g.DrawString("温度(℃)", font, Brushes.Red, 2, 4)
-            g.DrawString("湿度(％)", font, Brushes.Blue, plot.Right - 10, 4)
+            g.DrawString("湿度(％)", font, Brushes.Blue, plot.Right - 40, 4)
             g.DrawString(TimeText(0), font, Brushes.Black, plot.Left, plot.Bottom + 4)
             g.DrawString(TimeText(n - 1), font, Brushes.Black, plot.Right - 90, plot.Bottom + 4)
 

@@ -30,6 +30,8 @@ Namespace Global.System.IO.Ports
         End Sub
 
         Public Sub Open()
+            If isOpen Then Throw New InvalidOperationException("The port is already open.")
+
             Dim port As String = Environment.GetEnvironmentVariable("THERMOHYGROLOGGER_PORT")
             eepromPath = Environment.GetEnvironmentVariable("THERMOHYGROLOGGER_EEPROM")
 
@@ -106,12 +108,15 @@ Namespace Global.System.IO.Ports
             count = Math.Min(count, readings.Count)
             If count = 0 Then Exit Sub
 
-            SyncLock inBuffer
-                For Each line As String In readings.GetRange(readings.Count - count, count)
+            ' The records arrive one by one at the line's speed, ten bits a byte, each raising
+            ' DataReceived. The framework's event arguments cannot be made outside it: none is given.
+            For Each line As String In readings.GetRange(readings.Count - count, count)
+                SyncLock inBuffer
                     inBuffer.AddRange(Record(line))
-                Next line
-            End SyncLock
-            RaiseEvent DataReceived(Me, Nothing)
+                End SyncLock
+                RaiseEvent DataReceived(Me, Nothing)
+                Threading.Thread.Sleep(8 * 10 * 1000 \ BaudRate)
+            Next line
         End Sub
 
         ''' <summary>
