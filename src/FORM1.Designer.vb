@@ -337,7 +337,7 @@ Partial Class Form1
         Me.DataGridView1.Name = "DataGridView1"
         Me.DataGridView1.ReadOnly = True
         Me.DataGridView1.RowHeadersWidthSizeMode = System.Windows.Forms.DataGridViewRowHeadersWidthSizeMode.DisableResizing
-        Me.DataGridView1.RowTemplate.Height = 15
+        Me.DataGridView1.RowTemplate.Height = 18
         Me.DataGridView1.Size = New System.Drawing.Size(344, 217)
         Me.DataGridView1.TabIndex = 5
         '
