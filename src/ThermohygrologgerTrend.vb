@@ -40,6 +40,16 @@ Public Class ThermohygrologgerTrend
         tMax = CSng(Math.Ceiling(tMax / 10) * 10)
         If tMax = tMin Then tMax = tMin + 10
 
+        ' DrawLines needs two points, so a single reading is drawn as a point twice.
+        ReDim tempPoints(Math.Max(n, 2) - 1)
+        ReDim hrPoints(Math.Max(n, 2) - 1)
+        For i = 0 To tempPoints.Length - 1
+            Dim j As Integer = Math.Min(i, n - 1)
+            If n > 1 Then x = plot.Left + CSng(j) * plot.Width / (n - 1) Else x = plot.Left
+            tempPoints(i) = New PointF(x, ScaleY(plot, Form1.temp_dat(j), tMin, tMax))
+            hrPoints(i) = New PointF(x, ScaleY(plot, Form1.hr_dat(j), 0, 100))
+        Next i
+
         Using font As New Font(Me.Font.FontFamily, 8), gridPen As New Pen(Color.LightGray)
             For v = CInt(tMin) To CInt(tMax) Step 10
                 Dim y As Single = ScaleY(plot, v, tMin, tMax)
@@ -54,16 +64,6 @@ Public Class ThermohygrologgerTrend
             g.DrawString("湿度(％)", font, Brushes.Blue, plot.Right - 40, 4)
             g.DrawString(TimeText(0), font, Brushes.Black, plot.Left, plot.Bottom + 4)
             g.DrawString(TimeText(n - 1), font, Brushes.Black, plot.Right - 90, plot.Bottom + 4)
-
-            ' DrawLines needs two points, so a single reading is drawn as a point twice.
-            ReDim tempPoints(Math.Max(n, 2) - 1)
-            ReDim hrPoints(Math.Max(n, 2) - 1)
-            For i = 0 To tempPoints.Length - 1
-                Dim j As Integer = Math.Min(i, n - 1)
-                If n > 1 Then x = plot.Left + CSng(j) * plot.Width / (n - 1) Else x = plot.Left
-                tempPoints(i) = New PointF(x, ScaleY(plot, Form1.temp_dat(j), tMin, tMax))
-                hrPoints(i) = New PointF(x, ScaleY(plot, Form1.hr_dat(j), 0, 100))
-            Next i
         End Using
 
         Using tempPen As New Pen(Color.Red, 2), hrPen As New Pen(Color.Blue, 2)
