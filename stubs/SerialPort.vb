@@ -87,7 +87,6 @@ Namespace Global.System.IO.Ports
         End Sub
 
         Private Sub Answer(received As String)
-            Dim readings As New List(Of String)(File.ReadAllLines(eepromPath))
             Dim count As Integer
 
             Select Case received
@@ -96,7 +95,7 @@ Namespace Global.System.IO.Ports
                 Case "SAR2"
                     count = 1008
                 Case "SAR3"
-                    count = readings.Count
+                    count = Integer.MaxValue
                 Case "ERASE"
                     File.WriteAllText(eepromPath, "")
                     Exit Sub
@@ -104,7 +103,7 @@ Namespace Global.System.IO.Ports
                     Exit Sub
             End Select
 
-            readings.RemoveAll(Function(line) line.Trim() = "")
+            Dim readings As List(Of String) = File.ReadAllLines(eepromPath).Where(Function(line) line.Trim() <> "").ToList()
             count = Math.Min(count, readings.Count)
             If count = 0 Then Exit Sub
 
