@@ -36,6 +36,11 @@ Public Class Form1
     Public dat(105) As String
 
     Dim logPath As String = My.Application.Info.DirectoryPath & "\THERMOHYGROLOGGER.log"
+    ''' <summary>
+    ''' Set once Initialise_Timer1_Tick has put the whole log into TextBox1. FileExit writes the
+    ''' log only after that.
+    ''' </summary>
+    Dim logLoaded As Boolean
 
     ''' <summary>
     ''' Parallel arrays where one index is one reading. The upper bound of 100000 gives 100001
@@ -162,6 +167,7 @@ Public Class Form1
             TextBox1.Text = res
             sr.Close()
         End Using
+        logLoaded = True
 
         ToolStripStatusLabel1.Text = ""
     End Sub
@@ -366,6 +372,7 @@ Public Class Form1
             DataLogSet.DataTable1.Clear()
 
             Me.Text = title & " : " & newFileName
+            FileName = newFileName
         End If
     End Sub
 
@@ -378,6 +385,7 @@ Public Class Form1
         Dim cols() As Char = strSplitCol.ToCharArray()
         Dim dat_c() As String
         Dim dat_logS As String
+        Dim dat_chk() As Single
 
         If TextBox1.Text <> "" Then
             dr = MessageBox.Show("ログを保存せずに閉じますか?", "データログ温湿度計用連携ツール", MessageBoxButtons.YesNo)
@@ -396,6 +404,18 @@ Public Class Form1
         End If
 
         If OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            ' Every line is converted once before anything is cleared, so a file that is not a log
+            ' leaves the readings held now as they are.
+            Try
+                For Each dat_logS In System.IO.File.ReadAllLines(OpenFileDialog1.FileName, System.Text.Encoding.Default)
+                    dat_c = dat_logS.Split(cols)
+                    dat_chk = {CInt(dat_c(0)), CInt(dat_c(1)), CInt(dat_c(2)), CInt(dat_c(3)), CInt(dat_c(4)), Single.Parse(dat_c(5)), Single.Parse(dat_c(6))}
+                Next
+            Catch ex As Exception
+                MessageBox.Show("ログデータが読み込めません。", "注意", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End Try
+
             currentFileName = OpenFileDialog1.FileName
 
             For i = 0 To logdat_num
@@ -516,7 +536,9 @@ Public Class Form1
 
     Private Sub FileExit()
         ' On exit the log file is replaced with the current text, and Initialise_Timer1_Tick
-        ' reloads it on the next start.
+        ' reloads it on the next start. A log that was never loaded, or failed to load, is kept.
+        If Not logLoaded Then Exit Sub
+
         Using sw = New System.IO.StreamWriter(logPath, False, System.Text.Encoding.Default)
             sw.Write(TextBox1.Text)
 
@@ -834,12 +856,12 @@ Public Class Form1
 
         SerialPort1.DiscardInBuffer()
 
-        TextBox1.Text = ""
-
         Try
-            ' Errors from the write are ignored.
+            ' The text copy is cleared only once the command was sent.
             SerialPort1.Write("ERASE" + nlTransmit) 'EEPROM データ完全消去
+            TextBox1.Text = ""
         Catch ex As Exception
+            MessageBox.Show("通信エラー", "EEPROM データ完全消去", MessageBoxButtons.OK)
         End Try
     End Sub
 
@@ -882,6 +904,8 @@ Public Class Form1
     End Sub
 
     Private Sub ReceiveItemEnable()
+        mnuFileNew.Enabled = True
+        mnuFileOpen.Enabled = True
         mnuToolLogRead1.Enabled = True
         mnuToolLogRead2.Enabled = True
         mnuToolLogRead3.Enabled = True
@@ -890,9 +914,11 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Blocks new commands, the trend graph and erase while a read is in progress.
+    ''' Blocks new commands, the trend graph, erase, New and Open while a read is in progress.
     ''' </summary>
     Private Sub ReceiveItemDisable()
+        mnuFileNew.Enabled = False
+        mnuFileOpen.Enabled = False
         mnuToolLogRead1.Enabled = False
         mnuToolLogRead2.Enabled = False
         mnuToolLogRead3.Enabled = False

@@ -47,9 +47,16 @@ Public Class FileJobsTests
     <Fact>
     Public Sub OpenFillsGridTextAndTitle()
         Dim csv As String = TempFile(Readings)
-        Dim main = Start("", "")
+        Dim main = Start(Other, "")
 
-        Answer(Choose(csv, "Open"))
+        ' A file with a header line is refused before the readings held now are cleared.
+        Dim asked = Answer(Press("Yes"), Choose(TempFile("年,月,日,時,分,温度,湿度" & vbCrLf & Readings), "Open"), Press("OK"))
+        main.mnuFileOpen.PerformClick()
+        Assert.Equal("注意", asked(2))
+        Assert.Equal(Other, main.TextBox1.Text)
+        Assert.Equal(1, main.DataLogSet.DataTable1.Rows.Count)
+
+        Answer(Press("Yes"), Choose(csv, "Open"))
         main.mnuFileOpen.PerformClick()
 
         Assert.Equal(Readings, main.TextBox1.Text)
@@ -72,6 +79,13 @@ Public Class FileJobsTests
         File.Delete(csv)
         main.mnuFileSave.PerformClick()
         Assert.Equal(Readings, File.ReadAllText(csv))
+
+        ' After New the data has no file again, so Save asks for a name.
+        Answer(Press("Yes"))
+        main.mnuFileNew.PerformClick()
+        asked = Answer(Press("Cancel"))
+        main.mnuFileSave.PerformClick()
+        Assert.Single(asked)
         main.Close()
     End Sub
 
@@ -110,6 +124,14 @@ Public Class FileJobsTests
         main.mnuFileNew.PerformClick()
         main.Close()
         Assert.Equal("", File.ReadAllText(LogFile))
+
+        ' A window closed before its delayed load has run leaves the log as it was.
+        File.WriteAllText(LogFile, Readings)
+        Global.THERMOHYGROLOGGER_VB.My.MyProject.Forms.Form1 = Nothing
+        main = Global.THERMOHYGROLOGGER_VB.My.MyProject.Forms.Form1
+        main.Show()
+        main.Close()
+        Assert.Equal(Readings, File.ReadAllText(LogFile))
     End Sub
 
     <Fact>
