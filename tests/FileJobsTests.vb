@@ -126,10 +126,7 @@ Public Class FileJobsTests
         Assert.Equal("", File.ReadAllText(LogFile))
 
         ' A window closed before its delayed load has run leaves the log as it was.
-        File.WriteAllText(LogFile, Readings)
-        Global.THERMOHYGROLOGGER_VB.My.MyProject.Forms.Form1 = Nothing
-        main = Global.THERMOHYGROLOGGER_VB.My.MyProject.Forms.Form1
-        main.Show()
+        main = Start(Readings, waitForLoad:=False)
         main.Close()
         Assert.Equal(Readings, File.ReadAllText(LogFile))
     End Sub

@@ -12,16 +12,16 @@ Module Ui
 
     ''' <summary>
     ''' Opens the main window as the program does, after writing the log and .dat files when they
-    ''' are given, and waits until Initialise_Timer1 has loaded the log.
+    ''' are given, and waits until Initialise_Timer1 has loaded the log unless told not to.
     ''' </summary>
-    Function Start(Optional log As String = Nothing, Optional dat As String = Nothing) As Form1
+    Function Start(Optional log As String = Nothing, Optional dat As String = Nothing, Optional waitForLoad As Boolean = True) As Form1
         If log IsNot Nothing Then File.WriteAllText(LogFile, log)
         If dat IsNot Nothing Then File.WriteAllText(DatFile, dat)
 
         Global.THERMOHYGROLOGGER_VB.My.MyProject.Forms.Form1 = Nothing
         Dim main As Form1 = Global.THERMOHYGROLOGGER_VB.My.MyProject.Forms.Form1
         main.Show()
-        WaitFor(Function() main.ToolStripStatusLabel1.Text = "")
+        If waitForLoad Then WaitFor(Function() main.ToolStripStatusLabel1.Text = "")
         Return main
     End Function
 
