@@ -560,15 +560,15 @@ Public Class Form1
 
     Private Sub SerialPort1_DataReceived(sender As System.Object, e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
         Dim d(0 To 8) As Byte
-        Dim year3 As Integer
-        Dim month2 As Integer
-        Dim day1 As Integer
-        Dim hour0 As Integer
-        Dim min1 As Integer
-        Dim abs6 As Integer
-        Dim abs5 As Integer
-        Dim dot7 As Integer
-        Dim fix7 As Integer
+        Dim year_num As Integer
+        Dim month_num As Integer
+        Dim day_num As Integer
+        Dim hour_num As Integer
+        Dim min_num As Integer
+        Dim temp_int As Integer
+        Dim hr_int As Integer
+        Dim temp_dec As Integer
+        Dim hr_dec As Integer
         Dim buff As String
         Dim line_buff As String
         Dim time_size As Integer
@@ -602,18 +602,18 @@ Public Class Form1
                 ' Only d(0) to d(7) are filled. d(8) is never used.
                 SerialPort1.Read(d, 0, 8)
 
-                year3 = d(0)
-                month2 = d(1)
-                day1 = d(2)
-                hour0 = d(3)
-                min1 = d(4)
-                abs6 = d(5)
-                abs5 = d(6)
-                dot7 = d(7)
+                year_num = d(0)
+                month_num = d(1)
+                day_num = d(2)
+                hour_num = d(3)
+                min_num = d(4)
+                temp_int = d(5)
+                hr_int = d(6)
+                temp_dec = d(7)
 
                 ' d(3) is the high byte and d(2) the low byte. For example, d(3)=63 and d(2)=255
                 ' give 63*256+255 = 16383.
-                DataKensuu = hour0 * 256 + day1
+                DataKensuu = hour_num * 256 + day_num
             Next i
 
             time_size = 0
@@ -625,41 +625,41 @@ Public Class Form1
 
             SerialPort1.Read(d, 0, 8)
 
-            year3 = d(0)
+            year_num = d(0)
             ' The device sends the year as an offset from 2000.
-            year3 = year3 + 2000
-            month2 = d(1)
-            day1 = d(2)
-            hour0 = d(3)
-            min1 = d(4)
-            abs6 = d(5)
-            abs5 = d(6)
+            year_num = year_num + 2000
+            month_num = d(1)
+            day_num = d(2)
+            hour_num = d(3)
+            min_num = d(4)
+            temp_int = d(5)
+            hr_int = d(6)
             ' d(7) carries both decimal digits: the high nibble is the temperature tenths and the
             ' low nibble is the humidity tenths. For example, d(7)=&H53 gives 5 and 3.
-            dot7 = d(7) \ 16    '上位4ビット
-            fix7 = d(7) Mod 16  '下位4ビット
+            temp_dec = d(7) \ 16    '上位4ビット
+            hr_dec = d(7) Mod 16     '下位4ビット
 
-            ' Bit 7 of d(5) is the temperature sign. For example, d(5)=133 with dot7=2 gives -(133
-            ' Mod 128).2 = -5.2, and d(5)=25 with dot7=5 gives 25.5.
-            If (abs6 \ 128) = &H0 Then
-                temp_num = Single.Parse(CStr(abs6) + "." + CStr(dot7))
+            ' Bit 7 of d(5) is the temperature sign. For example, d(5)=133 with temp_dec=2 gives
+            ' -(133 Mod 128).2 = -5.2, and d(5)=25 with temp_dec=5 gives 25.5.
+            If (temp_int \ 128) = &H0 Then
+                temp_num = Single.Parse(CStr(temp_int) + "." + CStr(temp_dec))
             Else
-                temp_num = Single.Parse(CStr(abs6 Mod 128) + "." + CStr(dot7)) * -1
+                temp_num = Single.Parse(CStr(temp_int Mod 128) + "." + CStr(temp_dec)) * -1
             End If
 
-            ' For example, d(6)=60 with fix7=3 gives 60.3.
-            hr_num = Single.Parse(CStr(abs5) + "." + CStr(fix7))
+            ' For example, d(6)=60 with hr_dec=3 gives 60.3.
+            hr_num = Single.Parse(CStr(hr_int) + "." + CStr(hr_dec))
 
-            year_dat(logdat_num) = year3
-            month_dat(logdat_num) = month2
-            day_dat(logdat_num) = day1
-            hour_dat(logdat_num) = hour0
-            min_dat(logdat_num) = min1
+            year_dat(logdat_num) = year_num
+            month_dat(logdat_num) = month_num
+            day_dat(logdat_num) = day_num
+            hour_dat(logdat_num) = hour_num
+            min_dat(logdat_num) = min_num
             temp_dat(logdat_num) = temp_num
             hr_dat(logdat_num) = hr_num
 
             ' Same field order as the CSV lines that are loaded and saved.
-            buff = CStr(year3) + "," + CStr(month2) + "," + CStr(day1) + "," + CStr(hour0) + "," + CStr(min1) + "," + CStr(temp_num) + "," + CStr(hr_num)
+            buff = CStr(year_num) + "," + CStr(month_num) + "," + CStr(day_num) + "," + CStr(hour_num) + "," + CStr(min_num) + "," + CStr(temp_num) + "," + CStr(hr_num)
 
             line_buff = line_buff + buff + vbCrLf
 
@@ -673,7 +673,7 @@ Public Class Form1
         Next i
     End Sub
 
-    Private Delegate Sub AppendLineDelegate(ByVal line_editbuff1 As String)
+    Private Delegate Sub AppendLineDelegate(ByVal line_editbuff As String)
 
     ''' <summary>
     ''' Runs on the UI thread. The status count is always updated, but text is added only while
