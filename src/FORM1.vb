@@ -87,7 +87,6 @@ Public Class Form1
             Do
                 dat_f = sr.ReadLine()
                 If dat_f IsNot Nothing Then
-                    dat(i) = ""
                     dat(i) = dat_f
                     i = i + 1
                 End If
@@ -112,7 +111,6 @@ Public Class Form1
 
     Private Sub Initialise_Timer1_Tick(sender As System.Object, e As System.EventArgs) Handles Initialise_Timer1.Tick
         Dim fs As FileStream
-        Dim res As String
         Dim strSplitCol As String = ","
         Dim cols() As Char = strSplitCol.ToCharArray()
         Dim dat_c() As String
@@ -163,8 +161,7 @@ Public Class Form1
         ' The whole file is kept as text. That text, not the grid, is what FileSave, FileSaveAs
         ' and FileExit write out.
         Using sr = New System.IO.StreamReader(logPath, System.Text.Encoding.Default)
-            res = sr.ReadToEnd()
-            TextBox1.Text = res
+            TextBox1.Text = sr.ReadToEnd()
             sr.Close()
         End Using
         logLoaded = True
@@ -246,11 +243,9 @@ Public Class Form1
     End Sub
 
     Private Sub FileJoin()
-        Dim dr As DialogResult
-
         ' -1 is the "not set" value. Indexes outside 0 to 19 leave PortName as it was.
         If ComPort = -1 Then
-            dr = MessageBox.Show("COMポートを設定してください。", "接続", MessageBoxButtons.OK)
+            MessageBox.Show("COMポートを設定してください。", "接続", MessageBoxButtons.OK)
             Exit Sub
         End If
 
@@ -378,9 +373,7 @@ Public Class Form1
 
     Private Sub FileOpen()
         Dim dr As DialogResult
-        Dim title_ As String = ""
         Dim i As Integer
-        Dim res As String
         Dim strSplitCol As String = ","
         Dim cols() As Char = strSplitCol.ToCharArray()
         Dim dat_c() As String
@@ -432,8 +425,6 @@ Public Class Form1
             TextBox1.Text = ""
             DataLogSet.DataTable1.Clear()
 
-            logdat_num = 0
-
             Using sr = New System.IO.StreamReader(OpenFileDialog1.FileName, System.Text.Encoding.Default)
                 Do While sr.Peek() >= 0
                     dat_logS = sr.ReadLine()
@@ -458,12 +449,11 @@ Public Class Form1
             End Using
 
             Using sr = New System.IO.StreamReader(OpenFileDialog1.FileName, System.Text.Encoding.Default)
-                res = sr.ReadToEnd()
-                TextBox1.Text = res
+                TextBox1.Text = sr.ReadToEnd()
                 sr.Close()
             End Using
 
-            Me.Text = title & " : " & My.Computer.FileSystem.GetFileInfo(currentFileName).Name & title_
+            Me.Text = title & " : " & My.Computer.FileSystem.GetFileInfo(currentFileName).Name
             FileName = My.Computer.FileSystem.GetFileInfo(currentFileName).Name
             OpenFileDialog1.FileName = FileName
             OpenFileDialog1.InitialDirectory = My.Computer.FileSystem.GetFileInfo(currentFileName).DirectoryName
@@ -473,8 +463,6 @@ Public Class Form1
     End Sub
 
     Private Sub FileSave()
-        Dim title_ As String = ""
-
         ' A FileName still equal to the placeholder means the data was never saved or opened, so
         ' Save As runs instead.
         If FileName = newFileName Then
@@ -490,13 +478,12 @@ Public Class Form1
                 'StreamWriterを閉じる
                 sw.Close()
 
-                Me.Text = title & " : " & My.Computer.FileSystem.GetFileInfo(currentFileName).Name & title_
+                Me.Text = title & " : " & My.Computer.FileSystem.GetFileInfo(currentFileName).Name
             End Using
         End If
     End Sub
 
     Private Sub FileSaveAs()
-        Dim title_ As String = ""
         Dim dr As DialogResult
 
         SaveFileDialog1.FileName = FileName
@@ -523,7 +510,7 @@ Public Class Form1
 
                     currentFileName = SaveFileDialog1.FileName
 
-                    Me.Text = title & " : " & My.Computer.FileSystem.GetFileInfo(currentFileName).Name & title_
+                    Me.Text = title & " : " & My.Computer.FileSystem.GetFileInfo(currentFileName).Name
                     FileName = My.Computer.FileSystem.GetFileInfo(currentFileName).Name
                     OpenFileDialog1.InitialDirectory = My.Computer.FileSystem.GetFileInfo(currentFileName).DirectoryName
                     SaveFileDialog1.FileName = FileName
@@ -570,19 +557,10 @@ Public Class Form1
         Dim temp_dec As Integer
         Dim hr_dec As Integer
         Dim buff As String
-        Dim line_buff As String
         Dim time_size As Integer
         Dim i As Integer
-        Dim j As Integer
-        Dim k As Integer
-        Dim l As Integer
-        Dim buff_bunnsu As Integer
-        Dim dot_bin As Integer
-        Dim fix_bin As Integer
         Dim temp_num As Single
         Dim hr_num As Single
-
-        line_buff = ""
 
         ' Only whole 8-byte records are taken. For example, 20 waiting bytes give 2 records and
         ' leave 4 bytes for the next event.
@@ -660,8 +638,6 @@ Public Class Form1
 
             ' Same field order as the CSV lines that are loaded and saved.
             buff = CStr(year_num) + "," + CStr(month_num) + "," + CStr(day_num) + "," + CStr(hour_num) + "," + CStr(min_num) + "," + CStr(temp_num) + "," + CStr(hr_num)
-
-            line_buff = line_buff + buff + vbCrLf
 
             ' DataReceived runs on a SerialPort worker thread, so the text box and status label
             ' are updated on the UI thread through BeginInvoke.
@@ -881,7 +857,7 @@ Public Class Form1
 
     Private Sub HelpIndex()
         Try
-            Help.ShowHelp(CType(Me, Control), helpFileName)
+            Help.ShowHelp(Me, helpFileName)
         Catch ex As Exception
             MessageBox.Show("ヘルプファイルが見つかりません")
         End Try
