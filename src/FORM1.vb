@@ -293,8 +293,8 @@ Public Class Form1
         End Select
 
         ' Carriage return ends each command sent to the device.
-        nlReceive = Chr(&HD)
-        nlTransmit = Chr(&HD)
+        nlReceive = vbCr
+        nlTransmit = vbCr
 
         Err.Clear()
 
